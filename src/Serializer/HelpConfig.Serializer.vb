@@ -302,5 +302,29 @@ Public Class Topic
     <XmlAttribute("FileName")>
     Public Property FileName As String
 End Class
+<XmlRoot("Topics")>
+Public Class Topics
+    <XmlElement("Topic")>
+    Public Property TopicList As List(Of Topic)
+
+    Public Shared Function Deserialize(xmlstring As String) As Topics
+        Dim result As Topics = Nothing
+        If (Not String.IsNullOrEmpty(xmlstring)) Then
+            Using sr = New StringReader(xmlstring)
+                Using xr = New XmlTextReader(sr)
+                    xr.XmlResolver = Nothing
+                    Try
+                        Dim axSerializer As XmlSerializer = New XmlSerializer(GetType(Topics))
+                        result = DirectCast(axSerializer.Deserialize(xr), Topics)
+                    Catch ex As Exception
+                        Fehler.Protocol.Write(ex)
+                    End Try
+                End Using
+            End Using
+        End If
+
+        Return result
+    End Function
+End Class
 
 End Namespace
