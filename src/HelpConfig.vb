@@ -37,14 +37,15 @@ Public Class HelpConfig
             End If
         End If
 
+        ' The entry is looked up by this name, e.g. "Editor_HelpConfig.xml" gives ConfigName
+        ' "Editor", whether or not the file exists.
+        Me.ConfigName = System.IO.Path.GetFileNameWithoutExtension(Me.FileName)
+        If Me.ConfigName.ToLower().EndsWith("_helpconfig") Then
+            Me.ConfigName = Me.ConfigName.Substring(0, Me.ConfigName.LastIndexOf("_"))
+        End If
+
         ' Wenn keine sCynoDor_HelpConfig.xml existiert, dann angeschaute Datei ist die eines Addins
         If Not IO.File.Exists(Me.FileName) Then
-            ' The add-in's entry is looked up by this name in the main file, e.g.
-            ' "Editor_HelpConfig.xml" gives ConfigName "Editor".
-            Me.ConfigName = System.IO.Path.GetFileNameWithoutExtension(Me.FileName)
-            If Me.ConfigName.ToLower().EndsWith("_helpconfig") Then
-                Me.ConfigName = Me.ConfigName.Substring(0, Me.ConfigName.LastIndexOf("_"))
-            End If
             Me.FileName = System.IO.Path.Combine(Me.HelpDirectory, FilenameHelpconfig)
         End If
 
@@ -189,7 +190,8 @@ Public Class HelpConfig
     End Sub
 
     Public Function GetUri(topicID As Integer) As System.Uri
-
+        ' Reading HelpFile sets UseOnlineHelp, which GetURL reads first.
+        Dim loadedHelpFile As Serializer.HelpFile = Me.HelpFile
         Dim urlLink As String = Me.GetURL(topicID)
 
         ' The whole address is lowercased, path and topic part included.

@@ -27,4 +27,18 @@ Public Class HelpConfigTests
         Assert.EndsWith("/editor/index.html", config.GetUri(9).AbsoluteUri)
     End Sub
 
+    <Fact>
+    Public Sub ExistingConfigurationFileGivesItsEntry()
+        Dim fileName = IO.Path.Combine(NewFolder(), "Editor_HelpConfig.xml")
+        IO.File.WriteAllText(fileName, "<HelpConfig><Settings UseOnlineHelp=""false""/><HelpFiles>" &
+            "<HelpFile Config=""Editor"" Title=""Eigene Hilfe"" LocalURL=""edit"" Default=""start.html""/></HelpFiles></HelpConfig>")
+        Dim helpDirectory = NewFolder()
+        IO.Directory.CreateDirectory(IO.Path.Combine(helpDirectory, "edit"))
+
+        Dim config As New HelpConfig(fileName, helpDirectory, 3)
+
+        Assert.Equal("Eigene Hilfe", config.HelpFile.GetTitle())
+        Assert.EndsWith("/edit/start.html", config.GetUri(7).AbsoluteUri)
+    End Sub
+
 End Class

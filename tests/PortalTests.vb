@@ -55,9 +55,9 @@ Public Class PortalTests
     Public Sub OnlineHelpGivesPortalAddresses()
         Dim config As New HelpConfig(AddinFileName(), HelpConfigTests.NewFolder(), 3)
 
-        Assert.Equal("Editor-Hilfe", config.HelpFile.GetTitle())
         Assert.Equal("http://www.help-portal.example/help/3/editor/index.html?page7.html", config.GetUri(7).AbsoluteUri)
         Assert.Equal("http://www.help-portal.example/help/3/editor/index.html", config.GetUri(9).AbsoluteUri)
+        Assert.Equal("Editor-Hilfe", config.HelpFile.GetTitle())
     End Sub
 
     <Fact>
