@@ -135,10 +135,9 @@ Public Class HelpConfig
             If Me.HelpConfigDocument.Settings.UseOnlineHelp Then
                 ' Die Onlineversion in "Temp" speichern, weil wir sie downloaden müssen, bevor wir sie benutzen können.
                 Dim tempHelpConfig As String = IO.Path.Combine(System.IO.Path.GetTempPath(), IO.Path.GetFileName(Me.FileName))
-                ' On download failure DownloadHelpConfig writes the minimal configuration here, so
-                ' the document is then replaced by that one as well.
-                DownloadHelpConfig(tempHelpConfig)
-                If System.IO.File.Exists(tempHelpConfig) Then
+                ' On download failure DownloadHelpConfig writes the minimal configuration here; the
+                ' document is replaced only by a downloaded copy.
+                If DownloadHelpConfig(tempHelpConfig) Then
                     Me.FileName = tempHelpConfig
                     Me._helpConfigDocument = Serializer.HelpConfig.Deserialize(My.Computer.FileSystem.ReadAllText(Me.FileName))
                 End If
@@ -154,8 +153,10 @@ Public Class HelpConfig
 
     ''' <summary>
     ''' The remote name always comes from FileName; destFileName only says where the copy goes.
+    ''' Returns False when the download failed and the minimal configuration was written instead.
     ''' </summary>
-    Private Sub DownloadHelpConfig(destFileName As String)
+    Private Function DownloadHelpConfig(destFileName As String) As Boolean
+        Dim downloaded As Boolean = False
 
         ' Die Pfad URL zuammenstellen
         Dim helpConfigUrl As String = Helper.UrlCombine(HelpRoot, IO.Path.GetFileName(Me.FileName))
@@ -169,6 +170,7 @@ Public Class HelpConfig
         ' Versuchen, Datei downzuloaden.
         Try
             Helper.DownloadFile(helpConfigUrl, destFileName)
+            downloaded = True
         Catch ex As Exception
             ' falls etwas misslingt, eine Mini-Version der Helpconfig erstellen
 
@@ -187,7 +189,8 @@ Public Class HelpConfig
         If Not System.IO.File.Exists(localHelpConfig) Then
             System.IO.File.Copy(destFileName, localHelpConfig)
         End If
-    End Sub
+        Return downloaded
+    End Function
 
     Public Function GetUri(topicID As Integer) As System.Uri
         ' Reading HelpFile sets UseOnlineHelp, which GetURL reads first.

@@ -36,12 +36,16 @@ Public Class PortalTests
     End Sub
 
     <Fact>
-    Public Sub UnreachablePortalGivesTheMinimalConfiguration()
+    Public Sub UnreachablePortalGivesTheMinimalConfigurationOrKeepsTheLocalOne()
         Dim helpDirectory = HelpConfigTests.NewFolder()
+        Dim localFile = AddinFileName()
+        IO.File.WriteAllText(localFile, "<HelpConfig><Settings UseOnlineHelp=""true""/><HelpFiles>" &
+            "<HelpFile Config=""Editor"" Title=""Eigene Hilfe""/></HelpFiles></HelpConfig>")
         Dim proxy = WebRequest.DefaultWebProxy
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
         Try
             Dim config As New HelpConfig(AddinFileName(), helpDirectory, 3)
+            Assert.Equal("Eigene Hilfe", New HelpConfig(localFile, HelpConfigTests.NewFolder(), 3).HelpFile.GetTitle())
         Finally
             WebRequest.DefaultWebProxy = proxy
         End Try

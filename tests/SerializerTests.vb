@@ -42,9 +42,11 @@ Public Class SerializerTests
     End Sub
 
     <Fact>
-    Public Sub UnknownConfigGivesEntryWithFallbacks()
+    Public Sub EntryGivesFallbacksAndKeepsAnAbsoluteWebURL()
         Dim files As New Serializer.HelpFiles With {.HelpFileList = New List(Of Serializer.HelpFile) From {
-            New Serializer.HelpFile With {.Config = "Editor", .Title = "Editor-Hilfe"}}}
+            New Serializer.HelpFile With {.Config = "Editor", .Title = "Editor-Hilfe", .WebURL = "https://docs.example/Editor"}}}
+
+        Assert.Equal("https://docs.example/Editor", files.GetHelpFile("Editor").GetWebURL("http://root"))
 
         Dim entry = files.GetHelpFile("My_Addin")
 

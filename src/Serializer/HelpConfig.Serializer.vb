@@ -173,7 +173,7 @@ Public Class HelpFile
 
     Public Function GetWebURL(helpRoot As String) As String
         Dim result As String = Me.GetWebURL()
-        If Not result.StartsWith("http://") AndAlso Not result.StartsWith("www") Then
+        If Not result.StartsWith("http://") AndAlso Not result.StartsWith("https://") AndAlso Not result.StartsWith("www") Then
             result = Helper.UrlCombine(helpRoot, result)
         End If
 
