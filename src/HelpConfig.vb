@@ -174,13 +174,9 @@ Public Class HelpConfig
         Catch ex As Exception
             ' falls etwas misslingt, eine Mini-Version der Helpconfig erstellen
 
-            Dim helpConfigDoc As New XElement(XName.Get("HelpConfig"))
-            helpConfigDoc.Add(
-                              New XElement(XName.Get("Settings"), New XAttribute(XName.Get("UseOnlineHelp"), "true"), New XAttribute(XName.Get("Version"), "2"), "")
-                              )
-            helpConfigDoc.Add(
-                             New XElement(XName.Get("HelpFiles"), "")
-                             )
+            Dim helpConfigDoc As XElement = <HelpConfig/>
+            helpConfigDoc.Add(<Settings UseOnlineHelp="true" Version="2"></Settings>)
+            helpConfigDoc.Add(<HelpFiles></HelpFiles>)
             helpConfigDoc.Save(destFileName)
         End Try
         ' A copy goes to the help directory only when none exists there, so a local file is never
