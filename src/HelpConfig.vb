@@ -247,8 +247,8 @@ Public Class HelpConfig
         Dim result As String
         ' Bei nicht Onlinehilfe kann die Hilfe als File abgrufen werden:
         If IO.Directory.Exists(IO.Path.Combine(Me.HelpDirectory, Me.HelpFile.GetLocalURL())) Then
-            Dim urlLink1 As String = Helper.UrlCombine(Me.HelpDirectory, Me.HelpFile.GetLocalURL)
-            result = String.Format("file:///{0}", Helper.UrlCombine(urlLink1, fName))
+            Dim localFolder As String = Helper.UrlCombine(Me.HelpDirectory, Me.HelpFile.GetLocalURL)
+            result = String.Format("file:///{0}", Helper.UrlCombine(localFolder, fName))
         Else : result = String.Empty
         End If
         Return result

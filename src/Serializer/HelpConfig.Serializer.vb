@@ -25,8 +25,8 @@ Public Class HelpConfig
                 Using xr = New XmlTextReader(sr)
                     xr.XmlResolver = Nothing
                     Try
-                        Dim axSerializer As XmlSerializer = New XmlSerializer(GetType(HelpConfig))
-                        result = DirectCast(axSerializer.Deserialize(xr), HelpConfig)
+                        Dim ser As XmlSerializer = New XmlSerializer(GetType(HelpConfig))
+                        result = DirectCast(ser.Deserialize(xr), HelpConfig)
                     Catch ex As Exception
                         Fehler.Protocol.Write(ex)
                     End Try
@@ -158,8 +158,8 @@ Public Class HelpFile
 
                 ' Topic.xml holds bare Topic elements, which are wrapped in a Topics root before
                 ' parsing. A missing file gives an empty topic list.
-                Dim xmlTopcisText As String = String.Format("<?xml version=""1.0"" encoding=""utf-16""?><Topics>{0}</Topics>", My.Computer.FileSystem.ReadAllText(tmpPath))
-                result = Topics.Deserialize(xmlTopcisText)
+                Dim xmlTopicsText As String = String.Format("<?xml version=""1.0"" encoding=""utf-16""?><Topics>{0}</Topics>", My.Computer.FileSystem.ReadAllText(tmpPath))
+                result = Topics.Deserialize(xmlTopicsText)
             Else
                 result = Topics.Deserialize("<?xml version=""1.0"" encoding=""utf-16""?><Topics></Topics>")
             End If
@@ -213,8 +213,8 @@ Public Class HelpFile
                 Using xr = New XmlTextReader(sr)
                     xr.XmlResolver = Nothing
                     Try
-                        Dim axSerializer As XmlSerializer = New XmlSerializer(GetType(HelpFile))
-                        result = DirectCast(axSerializer.Deserialize(xr), HelpFile)
+                        Dim ser As XmlSerializer = New XmlSerializer(GetType(HelpFile))
+                        result = DirectCast(ser.Deserialize(xr), HelpFile)
                     Catch ex As Exception
                         Fehler.Protocol.Write(ex)
                     End Try
@@ -314,8 +314,8 @@ Public Class Topics
                 Using xr = New XmlTextReader(sr)
                     xr.XmlResolver = Nothing
                     Try
-                        Dim axSerializer As XmlSerializer = New XmlSerializer(GetType(Topics))
-                        result = DirectCast(axSerializer.Deserialize(xr), Topics)
+                        Dim ser As XmlSerializer = New XmlSerializer(GetType(Topics))
+                        result = DirectCast(ser.Deserialize(xr), Topics)
                     Catch ex As Exception
                         Fehler.Protocol.Write(ex)
                     End Try
