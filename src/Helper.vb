@@ -8,8 +8,7 @@ Public Class Helper
     Public Shared Function UrlCombine(url1 As String, url2 As String) As String
 
         If url1.EndsWith("/") Then
-            Dim pos = url1.LastIndexOf("/")
-            url1 = url1.Substring(0, pos)
+            url1 = url1.Substring(0, url1.LastIndexOf("/"))
         End If
 
         If url2.StartsWith("/") Then
@@ -67,10 +66,7 @@ Public Class Helper
 
         Dim dlg As New UserPasswordDLG
         If dlg.ShowDialog() = DialogResult.OK Then
-            Dim usr As String = dlg.txtUser.Text
-            Dim pwd As String = dlg.txtPassword.Text
-
-            System.Net.WebRequest.DefaultWebProxy.Credentials = New System.Net.NetworkCredential(usr, pwd)
+            System.Net.WebRequest.DefaultWebProxy.Credentials = New System.Net.NetworkCredential(dlg.txtUser.Text, dlg.txtPassword.Text)
             System.Net.ServicePointManager.Expect100Continue = False
         End If
 

@@ -41,13 +41,11 @@ Public Class HelpConfig
     ''' Returns Nothing when serialization fails; the error is only logged.
     ''' </summary>
     Public Function Serialize() As String
-        Dim temp As String
         Using xw = New StringWriter
             Try
                 Dim ser As New XmlSerializer(GetType(HelpConfig))
                 ser.Serialize(xw, Me)
-                temp = xw.ToString
-                Return temp
+                Return xw.ToString
 
             Catch ex As Exception
                 Fehler.Protocol.Write(ex)
@@ -194,7 +192,7 @@ Public Class HelpFile
         ' callers treat as the default page. An empty FileName is logged and still returned. Each
         ' GetTopics call reads Topic.xml again, so this lookup reads it twice.
         If Me.GetTopics(helpRoot, useOnlineHelp).TopicList.Where(Function(t) t.ID = topicID).Count() = 1 Then
-            Dim result = Me.GetTopics(helpRoot, useOnlineHelp).TopicList.Where(Function(t) t.ID = topicID).Select(Function(t) t).First()
+            Dim result = Me.GetTopics(helpRoot, useOnlineHelp).TopicList.Where(Function(t) t.ID = topicID).First()
 
             If String.IsNullOrEmpty(result.FileName) Then
                 Fehler.Protocol.Write(New Exception(String.Format(My.Resources.InvalidTopic, topicID)))
@@ -226,13 +224,11 @@ Public Class HelpFile
     End Function
 
     Public Function Serialize() As String
-        Dim temp As String
         Using xw = New StringWriter
             Try
                 Dim ser As New XmlSerializer(GetType(HelpFile))
                 ser.Serialize(xw, Me)
-                temp = xw.ToString
-                Return temp
+                Return xw.ToString
 
             Catch ex As Exception
                 Fehler.Protocol.Write(ex)
@@ -253,7 +249,7 @@ Public Class HelpFiles
         ' Matching on Config ignores case and needs exactly one entry. Otherwise a minimal
         ' HelpFile with only Config is built, so the default getters apply.
         If Me.HelpFileList.Where(Function(h) h.Config.ToLower() = name.ToLower()).Count = 1 Then
-            Return Me.HelpFileList.Where(Function(h) h.Config.ToLower() = name.ToLower()).Select(Function(h) h).First()
+            Return Me.HelpFileList.Where(Function(h) h.Config.ToLower() = name.ToLower()).First()
         End If
 
         Dim localHelpfile As New Xml.Linq.XDocument(New Xml.Linq.XDeclaration("1.0", "utf-16", Nothing))
@@ -263,13 +259,11 @@ Public Class HelpFiles
 
     End Function
     Public Function Serialize() As String
-        Dim temp As String
         Using xw = New StringWriter
             Try
                 Dim ser As New XmlSerializer(GetType(HelpFiles))
                 ser.Serialize(xw, Me)
-                temp = xw.ToString
-                Return temp
+                Return xw.ToString
 
             Catch ex As Exception
                 Fehler.Protocol.Write(ex)
